@@ -6,14 +6,13 @@ Imports Microsoft.VisualBasic.ApplicationServices
 Module Module1
 	Private OsLang as String
 	Public Sub Main()
-		Dim ssy As Globalization.CultureInfo
-		ssy=Threading.Thread.CurrentThread.CurrentUICulture
-		if ssy.Name="ja-JP" or ssy.Name="ja" then
+		Dim culture As CultureInfo
+		culture=Thread.CurrentThread.CurrentUICulture
+		if culture.Name="ja-JP" or culture.Name="ja" then
 			OsLang="Japan"
 		else
 			OsLang="English"
 		end if
-		ssy=Nothing
 
 		Dim os As OperatingSystem=Environment.OSVersion
 		Select case os.Platform
