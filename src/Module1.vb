@@ -55,10 +55,10 @@ Module Module1
 
 	Private Sub I386proc()
 		Try
-			Dim psi As Process=Process.Start("dpinst.exe")
-			psi.WaitForExit
-			psi.Close()
-			psi.Dispose()
+			Dim proc As Process=Process.Start("dpinst.exe")
+			proc.WaitForExit
+			proc.Close()
+			proc.Dispose()
 		Catch ex As Exception
 			MsgBox(ex.Message)
 			End
@@ -67,10 +67,10 @@ Module Module1
 
 	Private Sub AMD64proc()
 		Try
-			Dim psi As Process=Process.Start("dpinst64.exe")
-			psi.WaitForExit
-			psi.Close()
-			psi.Dispose()
+			Dim proc As Process=Process.Start("dpinst64.exe")
+			proc.WaitForExit
+			proc.Close()
+			proc.Dispose()
 		Catch ex As Exception
 			MsgBox(ex.Message)
 			End
