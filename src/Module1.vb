@@ -18,7 +18,7 @@ Module Module1
 		Select case os.Platform
 			Case PlatformID.Win32Windows
 				OTHERproc()
-			Case PlatformID.WIN32NT
+			Case PlatformID.Win32NT
 				' Version 4.x is NT 4.0 and 5.0 is Windows 2000; both are reported as unsupported.
 				if os.Version.Major = 4 or (os.Version.Major = 5 and os.Version.Minor = 0) then
 					OTHERproc()
