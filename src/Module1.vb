@@ -28,15 +28,15 @@ Module Module1
 					' 32-bit path.
 					env=Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
 					if env = "" or env = "x86" then
-						Dim env2 As String
+						Dim envW6432 As String
 						' A 32-bit process on 64-bit Windows sees "x86" above; this variable then
 						' names the real processor, so the 64-bit installer is chosen.
-						env2=Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432")
-						if env2 = "" or env2 = "x86" then
+						envW6432=Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432")
+						if envW6432 = "" or envW6432 = "x86" then
 							I386proc()
-						elseif env2 = "AMD64" then
+						elseif envW6432 = "AMD64" then
 							AMD64proc()
-						elseif env2 = "IA64" then
+						elseif envW6432 = "IA64" then
 							IA64proc()
 						else
 							OTHERproc()
